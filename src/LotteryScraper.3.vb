@@ -1,0 +1,136 @@
+Imports System.Threading
+Imports System.Text
+Imports System.Net.Mail
+Imports System.Net.Security
+Imports System.Security.Cryptography.MD5
+Imports System.Security.Cryptography
+Imports System.Security.Cryptography.X509Certificates
+Partial Public Class LotteryScraper
+    Private Function AcceptAnyCertificate(ByVal o As Object, ByVal s As X509Certificate, ByVal u As X509Chain, ByVal v As SslPolicyErrors) As Boolean
+        Return v = SslPolicyErrors.None
+    End Function
+    Public 版本号 As String
+    Public 彩票名称 As String
+    Public 更新时间点 As Date
+    Private CheckThread As Thread
+    Private Sub CheckVersion()
+        版本号 = FetchPage("yyxy.php?WQP=")
+        If Not (版本号 = "网络异常" Or IsNumeric(版本号) = False) Then
+            If 版本号 <> FileVersionInfo.GetVersionInfo(Application.StartupPath & "\bin\updt.exe").FileVersion Then
+                MsgBox("检测到新版本！确定后开始自动下载。", , )
+                System.Diagnostics.Process.Start("http://go.downloads.example/run.php")
+                Environment.Exit(0)
+            End If
+        End If
+        CheckThread.Abort()
+    End Sub
+    Private Function FetchPage(o As String) As String
+        Try
+            Dim c As New 返回网页源码
+            Return c.j("http://www.mirror-a.example/yy/" + o, Encoding.UTF8)
+        Catch ex As Exception
+            Return "网络异常"
+        End Try
+    End Function
+    Public Sub uncompress()
+        Dim p1 As New Process
+        p1.StartInfo.FileName = "\bin\7z.exe"
+        p1.StartInfo.Arguments = "e " & 彩票名称 & ".7z -y"
+        p1.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+        p1.Start()
+        p1.WaitForExit(3000)
+    End Sub
+    Private LineCodes() As Integer
+    Private LineLotteries As String()()
+    Public StatusLabel As ToolStripStatusLabel
+
+    Private Shared Switching As Boolean
+    Public 禁止换线路 As Boolean
+    Public Sub 获取最快线路()
+        If Switching = True Then Exit Sub
+        If 禁止换线路 = True Then Exit Sub
+        If 彩票名称.Contains("益彩网") = False And 彩票名称.Contains("体彩网") = False And 彩票名称.Contains("福彩网") = False And 彩票名称.Contains("竞彩网") = False And 彩票名称.Contains("bbbcn") = False Then Exit Sub
+        Switching = True
+        Dim a As Integer, p As New List(Of Thread)
+        Dim mytsl As ToolStripStatusLabel
+        Dim sw As New Stopwatch
+        mytsl = StatusLabel
+        StatusLabel.Text = "正在搜索最快线路"
+        Application.DoEvents()
+        StatusLabel = New ToolStripStatusLabel
+
+        CandidateLines.Clear()
+        ProbeResults.Clear()
+        ProbeTimes.Clear()
+        ProbeDelays.Clear()
+        For i = 0 To LineCodes.Length() - 1
+            If LineLotteries(i).Contains(彩票名称) Then
+                CandidateLines.Add(LineCodes(i))
+                ProbeResults.Add("")
+                ProbeTimes.Add("1970-01-01")
+                ProbeDelays.Add(0)
+                p.Add(New Thread(AddressOf ProbeLine))
+            End If
+        Next
+        For i = 0 To p.Count - 1
+            p(i).IsBackground = True
+            p(i).Start(i)
+        Next
+        sw.Restart()
+        While a <> p.Count AndAlso sw.ElapsedMilliseconds < 10000
+            a = 0
+            For i = 0 To p.Count - 1
+                Application.DoEvents()
+                If p(i).IsAlive = False Then a = a + 1
+            Next
+        End While
+        sw.Stop()
+        For i = 0 To p.Count - 1
+            p(i).Abort()
+        Next
+
+        Dim x As Integer = Integer.MaxValue, j As Integer = -1, u As String
+        u = ProbeResults.Max
+        For i = 0 To ProbeResults.Count - 1
+            If ProbeResults(i) = u Then
+                If x > ProbeDelays(i) Then
+                    x = ProbeDelays(i)
+                    j = CandidateLines(i)
+                End If
+            End If
+        Next
+        If j <> -1 Then
+            线路 = j
+        End If
+        StatusLabel = mytsl
+        StatusLabel.Text = "搜索最快线路完毕，最终定位到" & j & "线路"
+        Application.DoEvents()
+        Switching = False
+    End Sub
+    Private Sub ProbeLine(o As Object)
+        Dim a As New List(Of String())
+        Dim j As New List(Of Integer)
+        Dim sw As New Stopwatch
+        Dim b As New LotteryScraper
+        b.彩票名称 = 彩票名称
+        b.线路 = CandidateLines(o)
+
+        Try
+            sw.Restart()
+            a = b.手动下载数据("---2", 1, 0)
+            sw.Stop()
+            If a.Count > 0 Then
+                ProbeResults(o) = a(a.Count - 1)(0)
+                ProbeTimes(o) = b.更新时间点
+                ProbeDelays(o) = sw.ElapsedMilliseconds
+            End If
+
+        Catch ex As Exception
+        End Try
+    End Sub
+    Private CandidateLines As List(Of Integer)
+    Private ProbeResults As List(Of String)
+    Private ProbeTimes As List(Of Date)
+    Private ProbeDelays As List(Of Integer)
+
+End Class

@@ -24,7 +24,7 @@ Partial Public Class LotteryScraper
                     PageContent = s.j(Urls(序号), Encoding.UTF8)
                     PageContent = Split(PageContent, "NowDate = new Date(")(1)
                     PageContent = Split(PageContent, ");")(0)
-                    Dim x() As String = {Split(Split(PageContent, """")(1), ",")(0), "-", Split(Split(PageContent, """")(1), ",")(0), "-", Split(Split(PageContent, """")(1), ",")(0), " ", Split(Split(PageContent, """")(1), ",")(0), ":", Split(Split(PageContent, """")(1), ",")(0), ":", Split(Split(PageContent, """")(1), ",")(0)}
+                    Dim x() As String = {Split(Split(PageContent, """")(1), ",")(0), "-", Split(Split(PageContent, """")(1), ",")(1), "-", Split(Split(PageContent, """")(1), ",")(2), " ", Split(Split(PageContent, """")(1), ",")(3), ":", Split(Split(PageContent, """")(1), ",")(4), ":", Split(Split(PageContent, """")(1), ",")(5)}
                     临时返回 = DateTime.Parse(String.Concat(x))
                 Case 2
                     PageContent = s.j(Urls(序号), Encoding.UTF8)
@@ -42,7 +42,7 @@ Partial Public Class LotteryScraper
                     PageContent = s.j(Urls(序号), Encoding.UTF8)
                     PageContent = Split(PageContent, "NowDate = new Date(")(1)
                     PageContent = Split(PageContent, ");")(0)
-                    Dim x() As String = {Split(Split(PageContent, """")(1), ",")(0), "-", Split(Split(PageContent, """")(1), ",")(0), "-", Split(Split(PageContent, """")(1), ",")(0), " ", Split(Split(PageContent, """")(1), ",")(0), ":", Split(Split(PageContent, """")(1), ",")(0), ":", Split(Split(PageContent, """")(1), ",")(0)}
+                    Dim x() As String = {Split(Split(PageContent, """")(1), ",")(0), "-", Split(Split(PageContent, """")(1), ",")(1), "-", Split(Split(PageContent, """")(1), ",")(2), " ", Split(Split(PageContent, """")(1), ",")(3), ":", Split(Split(PageContent, """")(1), ",")(4), ":", Split(Split(PageContent, """")(1), ",")(5)}
                     临时返回 = DateTime.Parse(String.Concat(x))
                 Case 5
                     PageContent = s.j(Urls(序号), Encoding.UTF8)

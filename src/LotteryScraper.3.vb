@@ -6,6 +6,23 @@ Imports System.Security.Cryptography.MD5
 Imports System.Security.Cryptography
 Imports System.Security.Cryptography.X509Certificates
 Partial Public Class LotteryScraper
+    ''' <summary>
+    ''' Builds the game table, gives every line all the games, registers the certificate check and
+    ''' starts the version check. The host then hands in StatusLabel and 编码.
+    ''' </summary>
+    Public Sub New()
+        BuildLotteryTable()
+        LineCodes = {1, 2, 8, 9, 26, 31, 32, 34, 35}
+        LineLotteries = LineCodes.Select(Function(code) 全部彩票名称).ToArray()
+        非官方彩票 = New String() {}
+        CandidateLines = New List(Of Integer)
+        ProbeResults = New List(Of String)
+        ProbeTimes = New List(Of Date)
+        ProbeDelays = New List(Of Integer)
+        Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAnyCertificate
+        CheckThread = New Thread(AddressOf CheckVersion)
+        CheckThread.Start()
+    End Sub
     Private Function AcceptAnyCertificate(ByVal o As Object, ByVal s As X509Certificate, ByVal u As X509Chain, ByVal v As SslPolicyErrors) As Boolean
         Return v = SslPolicyErrors.None
     End Function
@@ -34,7 +51,7 @@ Partial Public Class LotteryScraper
     End Function
     Public Sub uncompress()
         Dim p1 As New Process
-        p1.StartInfo.FileName = "\bin\7z.exe"
+        p1.StartInfo.FileName = Application.StartupPath & "\bin\7z.exe"
         p1.StartInfo.Arguments = "e " & 彩票名称 & ".7z -y"
         p1.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
         p1.Start()
@@ -114,6 +131,8 @@ Partial Public Class LotteryScraper
         Dim b As New LotteryScraper
         b.彩票名称 = 彩票名称
         b.线路 = CandidateLines(o)
+        b.StatusLabel = StatusLabel
+        b.编码 = 编码
 
         Try
             sw.Restart()

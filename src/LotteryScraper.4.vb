@@ -11,11 +11,43 @@ Partial Public Class LotteryScraper
     Public 开奖间隔分钟 As Integer()
     Public 首开时间 As String()
     Public 末开时间 As String()
+    Public 跨天 As Boolean()
     Public 非官方彩票 As String()
     Public 上次成功时间点 As Date
     Public 失败次数 As Integer
     Public stopxc As Boolean
-    Private Shared LunarDayPrefixes As String()
+    Private Shared LunarDayPrefixes As String() = {"初一", "初二", "初三", "初四", "初五", "初六", "初七", "初八", "初九", "初十", "十一", "十二", "十三", "十四", "十五", "十六", "十七", "十八", "十九", "二十", "廿一", "廿二", "廿三", "廿四", "廿五", "廿六", "廿七", "廿八", "廿九", "三十"}
+
+    ''' <summary>
+    ''' One page of draws of 彩票名称 from the current 线路, as rows {issue, numbers}, oldest first;
+    ''' an empty array when nothing came. The page's address is the setting 线路页地址.
+    ''' </summary>
+    Private Function 获取某页数据(页 As Integer) As String()()
+        Dim 地址 As New Uri(String.Format(My.Settings.线路页地址, 线路, Uri.EscapeDataString(彩票名称), 页))
+        Dim 源码 As String = FetchPageByGet(地址, "", 地址)
+        Return (From 行 In 源码.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries) Select 行.Split(vbTab)).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' The Chinese lunar date as month then day, e.g. 正月初三; a leap month is named 闰 and the month it follows.
+    ''' </summary>
+    Public Function 返回农历(日期 As Date) As String
+        Dim 历 As New Globalization.ChineseLunisolarCalendar
+        Dim 月 As Integer = 历.GetMonth(日期), 闰月 As Integer = 历.GetLeapMonth(历.GetYear(日期))
+        Dim 月名 As String() = {"正", "二", "三", "四", "五", "六", "七", "八", "九", "十", "冬", "腊"}
+        Dim 闰 As String = If(月 = 闰月, "闰", "")
+        If 闰月 > 0 AndAlso 月 >= 闰月 Then 月 -= 1
+        Return 闰 & 月名(月 - 1) & "月" & LunarDayPrefixes(历.GetDayOfMonth(日期) - 1)
+    End Function
+
+    ''' <summary>
+    ''' The scheduled time of a draw "yyyyMMdd-n" of 彩票名称's game: the day's 首开时间 plus n - 1 intervals.
+    ''' </summary>
+    Private Function 返回理论开奖时间(期号 As String) As Date
+        Dim num As Integer = Array.IndexOf(全部彩票名称, 彩票名称)
+        Dim parts As String() = 期号.Split("-"c)
+        Return CDate(parts(0).Insert(6, "-").Insert(4, "-") & " " & 首开时间(num)).AddMinutes((CInt(parts(1)) - 1) * 开奖间隔分钟(num))
+    End Function
 
     Public Function 获取缺少数据(最新期号 As [String], 备用期数 As Integer, 自动模式 As Boolean) As List(Of String())
         Dim flag As Boolean = False
@@ -282,7 +314,7 @@ Partial Public Class LotteryScraper
 
         ' Low-frequency lotteries use a separate source and skip all trimming below.
         If Not 高频属性(num) Then
-            result = 返回低频彩票数据()
+            result = 返回低频彩票数据(线路)
         Else
 
             If Not 期号可预测时间(num) Then

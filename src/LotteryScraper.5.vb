@@ -9,8 +9,22 @@ Partial Public Class LotteryScraper
     ''' 一天或年期数 is the highest draw number per day or year. Passing it starts a new day or year.
     ''' </summary>
     Public 未知彩票一天或一年期数 As Integer
-    Private _cookieHeader As String
+    Private _cookieHeader As String = ""
     Dim _responseText As String
+    Private Structure GetRequestParameters
+        Dim RefPageUri As Uri
+        Dim Cookies As String
+        Dim GetPageUri As Uri
+    End Structure
+    Private Structure PostRequestParameters
+        Dim RefPageUri As Uri
+        Dim Cookies As String
+        Dim PostPageUri As Uri
+        Dim PostMsg As String
+        Dim Proxy As String
+    End Structure
+    Private get参数 As GetRequestParameters
+    Private post参数 As PostRequestParameters
     Public 编码 As Encoding
 
     ''' <summary>
@@ -28,8 +42,7 @@ Partial Public Class LotteryScraper
                 If CLng(a(1)) + 1 <= 一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)) Then
                     目标期号 = a(0) & Format(CLng(a(1)) + 1, "000")
                 Else
-                    a(0) = Format(CLng(a(0)), "0000年")
-                    目标期号 = Format(CLng(a(0)) + 1, "0000年") & "001期"
+                    目标期号 = Format(CLng(a(0)) + 1, "0000") & "001"
                 End If
             Else
                 If 最新期号.Contains("-") Then
@@ -37,9 +50,8 @@ Partial Public Class LotteryScraper
                     If CLng(a(1)) + 1 <= 一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)) Then
                         目标期号 = a(0) & "-" & Format(CLng(a(1)) + 1, StrDup(a(1).Length, "0"))
                     Else
-                        a(0) = Format(CLng(a(0)), "0000年")
-                        Dim aa As Date = Date.Parse(a(0))
-                        目标期号 = Format(aa.AddDays(+1), "00月") & "-" & StrDup(a(1).Length - 1, "0") & "1期"
+                        Dim aa As Date = Date.Parse(Format(CLng(a(0)), "0000-00-00"))
+                        目标期号 = Format(aa.AddDays(+1), "yyyyMMdd") & "-" & StrDup(a(1).Length - 1, "0") & "1"
                     End If
                 Else
                     目标期号 = Format(CLng(最新期号) + 1, StrDup(最新期号.Length, "0"))
@@ -56,9 +68,8 @@ Partial Public Class LotteryScraper
             If CLng(b(1)) + 1 <= 未知彩票一天或一年期数 Then
                 目标期号 = b(0) & "-" & Format(CLng(b(1)) + 1, StrDup(b(1).Length, "0"))
             Else
-                b(0) = Format(CLng(b(0)), "0000年")
-                Dim aa As Date = Date.Parse(b(0))
-                目标期号 = Right(Format(aa.AddDays(+1), "00月"), b(0).Length) & "-" & StrDup(b(1).Length - 1, "0") & "1期"
+                Dim aa As Date = Date.Parse(Format(CLng(b(0)), "0000-00-00"))
+                目标期号 = Right(Format(aa.AddDays(+1), "yyyyMMdd"), b(0).Length) & "-" & StrDup(b(1).Length - 1, "0") & "1"
             End If
         End If
         Return 目标期号
@@ -95,8 +106,7 @@ Partial Public Class LotteryScraper
                 If CInt(a(1)) - 1 > 0 Then
                     old期号 = a(0) & Format(CInt(a(1)) - 1, "000")
                 Else
-                    a(0) = Format(CInt(a(0)), "0000年")
-                    old期号 = Format(CInt(a(0)) - 1, "0000年") & 一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称))
+                    old期号 = Format(CInt(a(0)) - 1, "0000") & 一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称))
                 End If
             Else
                 If 最新期号.Contains("-") Then
@@ -107,17 +117,15 @@ Partial Public Class LotteryScraper
                             ' input had.
                             old期号 = a(0) & "-" & Format(CInt(a(1)) - 1, "000")
                         Else
-                            a(0) = Format(CInt(a(0)), "0000年")
-                            Dim aa As Date = Date.Parse(a(0))
-                            old期号 = Format(aa.AddDays(-1), "00月") & "-" & Format(一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)), "000")
+                            Dim aa As Date = Date.Parse(Format(CInt(a(0)), "0000-00-00"))
+                            old期号 = Format(aa.AddDays(-1), "yyyyMMdd") & "-" & Format(一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)), "000")
                         End If
                     Else
                         If CInt(a(1)) - 1 > 0 Then
                             old期号 = a(0) & "-" & Format(CInt(a(1)) - 1, "000")
                         Else
-                            a(0) = Format(CInt(a(0)), "0000年")
-                            Dim aa As Date = Date.Parse(a(0))
-                            old期号 = Format(aa.AddDays(-1), "00月") & "-" & Format(一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)), "000")
+                            Dim aa As Date = Date.Parse(Format(CInt(a(0)), "0000-00-00"))
+                            old期号 = Format(aa.AddDays(-1), "yyyyMMdd") & "-" & Format(一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)), "000")
                         End If
                     End If
                 Else
@@ -166,6 +174,18 @@ Partial Public Class LotteryScraper
         Return newlist.ToArray
     End Function
 #Region "收号操作"
+    ''' <summary>
+    ''' Requests url and returns the cookies the site set for it, as a Cookie header.
+    ''' </summary>
+    Private Function GetCookieString(ByVal url As String) As String
+        Dim web As HttpWebRequest = HttpWebRequest.Create(url)
+        web.CookieContainer = New CookieContainer
+        web.GetResponse().Close()
+        Return web.CookieContainer.GetCookieHeader(New Uri(url))
+    End Function
+    Private Function 返回网页源码2(ByVal url As String) As String
+        Return New 返回网页源码().j(url, 编码)
+    End Function
     ''' <summary>
     ''' Sends on a background thread and pumps the message loop so the form stays responsive.
     ''' Returns after 20 s, when stopxc is set, or once a body arrives. A timeout, a failure and an

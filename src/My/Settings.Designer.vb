@@ -17,6 +17,16 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        '{0} the line, {1} the game's name, {2} the page
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:18765/line/{0}/{1}/{2}")>  _
+        Public ReadOnly Property 线路页地址() As String
+            Get
+                Return CType(Me("线路页地址"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

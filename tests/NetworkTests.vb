@@ -52,9 +52,10 @@ Public Class NetworkTests
         Assert.Equal(s.返回腾讯分分彩下期期号(known), rows(0)(0))
         AssertConsecutive(s, rows)
 
+        Dim newest = s.根据时间返回腾讯分分彩期号(Format(Now, "yyyy-MM-dd HH:mm:00"))
         rows = s.返回腾讯分分彩缺少的数据("", 0, 30)
         Assert.Equal(30, rows.Count)
-        Assert.Equal(s.根据时间返回腾讯分分彩期号(Format(Now, "yyyy-MM-dd HH:mm:00")), rows.Last()(0))
+        Assert.Contains(rows.Last()(0), {newest, s.返回腾讯分分彩下期期号(newest)})
         AssertConsecutive(s, rows)
     End Sub
 

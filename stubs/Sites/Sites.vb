@@ -89,7 +89,7 @@ Module Sites
             Case "www.time.pw/"
                 ' This site's parser reads hour, minute and second from the month's field.
                 Return "<script>var initialTime = new Date(" & Format(now, "yyyy)M,d") & "和);</script>"
-            Case "ws.mmxc.com/time/index.php" : Return CLng((now - #1/1/1970#).TotalSeconds).ToString()
+            Case "ws.mmxc.com/time/index.php" : Return CLng(Fix((now - #1/1/1970#).TotalSeconds)).ToString()
             Case "www.ntsc.ac.cn/" : Return Format(now, "yyyy-MM-dd HH:mm:ss")
             Case "www.mirror-a.example/yy/yyxy.php" : Return Version
         End Select

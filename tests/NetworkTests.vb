@@ -103,16 +103,9 @@ Public Class NetworkTests
 
     <Fact>
     Public Sub NetworkTimeIsTheSitesClock()
-        ' www.time.pw is left out: its parser reads hour, minute and second from the month's field.
-        Dim proxy = WebRequest.DefaultWebProxy
-        WebRequest.DefaultWebProxy = New WebProxy(proxy.GetProxy(New Uri("http://www.ntsc.ac.cn/")), False, {"www\.time\.pw"})
-        Try
-            Dim before = Now.AddSeconds(-1)
-            Dim t = New LotteryScraper().返回时间(False)
-            Assert.InRange(t, before, Now)
-        Finally
-            WebRequest.DefaultWebProxy = proxy
-        End Try
+        Dim before = Now.AddSeconds(-1)
+        Dim t = New LotteryScraper().返回时间(False)
+        Assert.InRange(t, before, Now)
     End Sub
 
     <Fact>

@@ -2,7 +2,8 @@
 ' second argument) and answers two ways: as the HTTP proxy for the hosts the code names (the request
 ' line then carries the whole URL), and directly for the line pages of My.Settings.线路页地址.
 ' Draws are made from the clock and the issue by a seeded generator. The first argument is the
-' version that the update check is told. HTTPS (CONNECT) is not served.
+' version that the update check is told. HTTPS (CONNECT) is not served, nor www.time.pw: 返回时间xc's case 2
+' reads hour, minute and second from the month's field, so that site gets the 404 and is skipped.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -86,9 +87,6 @@ Module Sites
                 Return TencentPage(now, If(method = "POST", CInt(body.Split("/"c)(0).Replace("lotteryDraw_", "")), 1))
             Case "www.time.ac.cn/timeform.ashx", "time.cloud-time.org/"
                 Return "<script>var NowDate = new Date(""" & Format(now, "yyyy,M,d,H,m,s") & """);</script>"
-            Case "www.time.pw/"
-                ' This site's parser reads hour, minute and second from the month's field.
-                Return "<script>var initialTime = new Date(" & Format(now, "yyyy)M,d") & "和);</script>"
             Case "ws.mmxc.com/time/index.php" : Return CLng(Fix((now - #1/1/1970#).TotalSeconds)).ToString()
             Case "www.ntsc.ac.cn/" : Return Format(now, "yyyy-MM-dd HH:mm:ss")
             Case "www.mirror-a.example/yy/yyxy.php" : Return Version

@@ -12,7 +12,8 @@ Partial Public Class LotteryScraper
         Dim 序号 As Integer = CInt(线路)
         Dim s = New 返回网页源码
         Try
-            PageContent = ""
+            ' Each thread reads its own page.
+            Dim PageContent As String = ""
             Select Case 序号
                 Case 0
                     PageContent = FetchPageByGet(New Uri(Urls(序号)), GetCookieString(Urls(序号)), New Uri(Urls(序号)))

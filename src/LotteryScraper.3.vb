@@ -50,12 +50,13 @@ Partial Public Class LotteryScraper
         End Try
     End Function
     Public Sub uncompress()
-        Dim p1 As New Process
-        p1.StartInfo.FileName = Application.StartupPath & "\bin\7z.exe"
-        p1.StartInfo.Arguments = "e " & 彩票名称 & ".7z -y"
-        p1.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-        p1.Start()
-        p1.WaitForExit(3000)
+        Using p1 As New Process
+            p1.StartInfo.FileName = Application.StartupPath & "\bin\7z.exe"
+            p1.StartInfo.Arguments = "e " & 彩票名称 & ".7z -y"
+            p1.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+            p1.Start()
+            p1.WaitForExit(3000)
+        End Using
     End Sub
     Private LineCodes() As Integer
     Private LineLotteries As String()()

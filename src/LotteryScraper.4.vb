@@ -230,6 +230,8 @@ Partial Public Class LotteryScraper
                     End If
                 Else
                     失败次数 = 0
+                    ' An empty page once stopxc is set ends the walk back, as in the branch above.
+                    If pageData.Length = 0 Then flag = True
                 End If
 
                 ' Pages are scanned from the end. The scan stops at the first issue not after
@@ -382,10 +384,10 @@ Partial Public Class LotteryScraper
     End Function
 
     Public Function PK10期号转标准(期号 As String, 开奖时间 As Date) As String
-        Dim startTime As Date = CDate(Format(Now, StringTable.StringPool.Get(9646)) & StringTable.StringPool.Get(14066))
-        Dim endTime As Date = CDate(Format(Now, StringTable.StringPool.Get(9646)) & StringTable.StringPool.Get(14086))
-        ' Counts 5-minute slots from today's start time: 12 minutes after it gives 1 + 2 = 3. The
-        ' start always uses today's date, whatever the date of 开奖时间.
+        Dim startTime As Date = CDate(Format(开奖时间, StringTable.StringPool.Get(9646)) & StringTable.StringPool.Get(14066))
+        Dim endTime As Date = CDate(Format(开奖时间, StringTable.StringPool.Get(9646)) & StringTable.StringPool.Get(14086))
+        ' Counts 5-minute slots from the start time on the day of 开奖时间: 12 minutes after it gives
+        ' 1 + 2 = 3.
         Dim num As Integer = CInt(1.0 + Math.Floor((开奖时间 - startTime).TotalMinutes / 5.0))
         Return Format(开奖时间, StringTable.StringPool.Get(10912) & Format(num, StringTable.StringPool.Get(12998)))
     End Function

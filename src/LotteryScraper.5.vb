@@ -11,6 +11,8 @@ Partial Public Class LotteryScraper
     Public 未知彩票一天或一年期数 As Integer
     Private _cookieHeader As String = ""
     Dim _responseText As String
+    ' The GET request whose answer FetchPageByGet is waiting for; a late answer to an earlier one is dropped.
+    Private _getRequest As HttpWebRequest
     Private Structure GetRequestParameters
         Dim RefPageUri As Uri
         Dim Cookies As String
@@ -197,6 +199,7 @@ Partial Public Class LotteryScraper
         get参数.GetPageUri = GetPageUri
         ' This is process-wide and applies to connections opened after it.
         ServicePointManager.DefaultConnectionLimit = 10000
+        _getRequest = Nothing
         _responseText = ""
         Dim Sth As New Threading.Thread(AddressOf SendGetRequest)
         Dim w As New Stopwatch
@@ -238,6 +241,7 @@ Partial Public Class LotteryScraper
             ' Sends the cookies saved from the last GET response, not the Cookies argument.
             web.CookieContainer.SetCookies(get参数.GetPageUri, _cookieHeader)
 
+            _getRequest = web
             web.BeginGetResponse(AddressOf HandleGetResponse, web)
         Catch ex As Exception
             sthsb &= vbCrLf & "错误描述：”" & get参数.GetPageUri.AbsoluteUri & "“；异常：" & ex.Message & "。"
@@ -278,7 +282,7 @@ Partial Public Class LotteryScraper
             web.Headers("Accept-Language") = "zh-CN"
             web.Timeout = 20000
             web.ReadWriteTimeout = web.Timeout
-            web.Headers.Set("Accept-Encoding", "gzip, deflate")
+            web.AutomaticDecompression = DecompressionMethods.GZip Or DecompressionMethods.Deflate
             web.Referer = post参数.RefPageUri.AbsoluteUri
             web.ContentType = "application/x-www-form-urlencoded"
             web.UserAgent = "Mozilla/5.0 (Windows NT 6.1; WOW64; Trident/7.0; rv:11.0) like Gecko"
@@ -305,6 +309,7 @@ Partial Public Class LotteryScraper
     End Sub
     Private Sub HandleGetResponse(ByVal ar As IAsyncResult)
         Dim httpRequest As HttpWebRequest = TryCast(ar.AsyncState, HttpWebRequest)
+        If httpRequest IsNot _getRequest Then httpRequest.Abort() : Return
         Dim httpResponse As HttpWebResponse
         Try
             httpResponse = TryCast(httpRequest.EndGetResponse(ar), HttpWebResponse)

@@ -120,8 +120,9 @@ Partial Public Class LotteryScraper
             Return 返回腾讯分分彩缺少的数据
 
         Catch ex As Exception
-            ' On any exception the rows are returned in page order, not reversed.
-            Return 返回腾讯分分彩缺少的数据
+            ' Any exception reaches the caller, so rows read before it are never taken for a
+            ' complete result.
+            Throw
         End Try
 
     End Function

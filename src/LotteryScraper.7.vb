@@ -141,7 +141,7 @@ Partial Public Class LotteryScraper
 
                         ' Only the first character of the joined fields is tested for a digit, not
                         ' the whole string.
-                        If IsNumeric(Join(list2.ToArray, "")(0)) Then
+                        If IsNumeric(Left(Join(list2.ToArray, ""), 1)) Then
                             ' CQ3D and SSQ keep a tab between the numbers; the other games
                             ' concatenate them with no separator.
                             lsTxt.Add(New String() {h(0), Join(list2.ToArray, vbTab)})
@@ -160,7 +160,7 @@ Partial Public Class LotteryScraper
                         For j = 2 To 8
                             list2.Add(h(j))
                         Next
-                        If IsNumeric(Join(list2.ToArray, "")(0)) Then
+                        If IsNumeric(Left(Join(list2.ToArray, ""), 1)) Then
                             lsTxt.Add(New String() {h(0), Join(list2.ToArray, "")})
                         End If
                     Next
@@ -178,7 +178,7 @@ Partial Public Class LotteryScraper
                             list2.Add(h(j))
                         Next
 
-                        If IsNumeric(Join(list2.ToArray, "")(0)) Then
+                        If IsNumeric(Left(Join(list2.ToArray, ""), 1)) Then
                             lsTxt.Add(New String() {h(0), Join(list2.ToArray, vbTab)})
                         End If
                     Next
@@ -192,7 +192,7 @@ Partial Public Class LotteryScraper
                 地址 = "http://kaijiang.500wan.com/static/info/kaijiang/xml/cqssc/" & Int32.MaxValue
             End If
             If 彩票名称 = "BJ3D" Then
-                地址 = "http://kaijiang.500wan.com/static/info/kaijiang/xml/pks/" & Int32.MaxValue
+                地址 = "http://kaijiang.500wan.com/static/info/kaijiang/xml/3d/" & Int32.MaxValue
             End If
 
             If 彩票名称 = "PL3" Then

@@ -573,7 +573,7 @@ Partial Public Class LotteryScraper
             .数字型属性 = True
             .期号可预测时间 = False
             .一天或年期数 = 179
-            .开奖间隔分钟 = 20
+            .开奖间隔分钟 = 5
             .首开时间 = StringTable.StringPool.GetString(2020)
             .末开时间 = StringTable.StringPool.GetString(2040)
             .跨天 = False

@@ -21,13 +21,18 @@ Public Class NetworkTests
     Public Sub LowFrequencyRoutesReadEachSitesRows()
         Dim page = Served("http://www.caipig.com/pk101/pk10ad/")
         Dim rows = Scraper("PK10").返回低频彩票数据(0)
-        Assert.Equal(page.Length - 1, rows.Count)
+        Assert.Equal(page.Count(Function(l) l.Length > 2) - 1, rows.Count)
         Assert.Equal({page(1)(0), String.Concat(page(1).Skip(2).Take(7))}, rows(0))
+        page = Served("http://www.caipig.com/3d/cqsxd3/")
+        Assert.Equal(page.Count(Function(l) l.Length > 2) - 1, Scraper("CQ3D").返回低频彩票数据(0).Count)
 
         Dim records = Served("http://kaijiang.500wan.com/static/info/kaijiang/xml/cqssc/2147483647").Skip(1).ToArray()
         rows = Scraper("CQSSC").返回低频彩票数据(1)
         Assert.Equal(records.Length, rows.Count)
         Assert.Equal({records.Last()(0).Replace("row expect", ""), records.Last()(1)}, rows.Last())
+
+        records = Served("http://kaijiang.500wan.com/static/info/kaijiang/xml/3d/2147483647").Skip(1).ToArray()
+        Assert.Equal(records.Select(Function(r) r(1)), Scraper("BJ3D").返回低频彩票数据(1).Select(Function(r) r(1)))
 
         records = Served("http://daquan.trade.500wan.com/data/qihao/3d/").Skip(1).ToArray()
         rows = Scraper("BJ3D").返回低频彩票数据(2)
@@ -57,6 +62,8 @@ Public Class NetworkTests
         Assert.Equal(30, rows.Count)
         Assert.Contains(rows.Last()(0), {newest, s.返回腾讯分分彩下期期号(newest)})
         AssertConsecutive(s, rows)
+
+        Assert.ThrowsAny(Of Exception)(Function() s.返回腾讯分分彩缺少的数据("", 0, 40))
     End Sub
 
     Private Shared Function Issues(rows As IEnumerable(Of String())) As String()
@@ -85,6 +92,23 @@ Public Class NetworkTests
         Dim known = yesterday(yesterday.Length - 3)(0)
         Assert.Equal(Issues(both.Where(Function(r) r(0) > known)), Issues(s.获取缺少数据(known, 0, False)))
         Assert.Equal(Issues(both.Skip(both.Length - 4)), Issues(s.手动下载数据("", 4, 0)))
+    End Sub
+
+    <Fact>
+    Public Sub StoppedDownloadEndsAndItsLatePageIsNotTakenForTheNext()
+        Dim s = Scraper(StringTable.StringPool.GetString(470))
+        s.线路 = 2
+        Dim stopped = Threading.Tasks.Task.Run(Function() s.获取缺少数据("20230501-001", 0, False))
+        Threading.Thread.Sleep(300)
+        s.stopxc = True
+        Assert.True(stopped.Wait(10000))
+        Assert.Empty(stopped.Result)
+
+        Dim game = StringTable.StringPool.GetString(686)
+        s.彩票名称 = game
+        s.stopxc = False
+        Dim newest = s.获取缺少数据("", 1, False).Single()
+        Assert.Equal(Served("http://127.0.0.1:18765/line/2/" & Uri.EscapeDataString(game) & "/1").Single(Function(r) r(0) = newest(0)), newest)
     End Sub
 
     <Fact>

@@ -80,7 +80,8 @@ Module Sites
             Case "kaijiang.500wan.com/static/info/kaijiang/xml/cqssc/2147483647", "daquan.trade.500wan.com/data/qihao/cqssc/"
                 Return RecordPage("cqssc", FrequentIssues(now), 5)
             Case "kaijiang.500wan.com/static/info/kaijiang/xml/pks/2147483647" : Return RecordPage("pks", DailyIssues(now), 5)
-            Case "daquan.trade.500wan.com/data/qihao/3d/" : Return RecordPage("3d", DailyIssues(now), 3)
+            Case "kaijiang.500wan.com/static/info/kaijiang/xml/3d/2147483647", "daquan.trade.500wan.com/data/qihao/3d/"
+                Return RecordPage("3d", DailyIssues(now), 3)
             Case "daquan.trade.500wan.com/data/qihao/pl3/" : Return RecordPage("pl3", DailyIssues(now), 3)
             Case "app.cp.360.cn/ssc/info_t20.html", "kaijiang.zhcw.com/zhcw/html/ssc/list_1.html"
                 If method = "GET" Then extra = "Set-Cookie: tdata=" & Format(now, "HHmmss") & "; path=/" & vbCrLf
@@ -121,7 +122,7 @@ Module Sites
         Return Enumerable.Range(0, 30).Select(Function(n) now.AddDays(n - 29)).Select(Function(d) d.Year & Format(d.DayOfYear, "000")).ToArray()
     End Function
 
-    ''' <summary>Page of a line: rows "issue TAB numbers", oldest first.</summary>
+    ''' <summary>Page of a line: rows "issue TAB numbers", oldest first. Line 2 is slow: it answers after 2 s.</summary>
     Private Function LinePage(line As Integer, game As String, page As Integer) As String
         Dim now As Date = Date.Now
         Dim issues As String()
@@ -135,13 +136,17 @@ Module Sites
             Case Else ' page i: the day i - 1 days back
                 issues = FrequentIssues({now.AddDays(1 - page)}, now)
         End Select
+        If line = 2 Then Thread.Sleep(2000)
         Return String.Concat(issues.Select(Function(i) i & vbTab & Join(Draw(game, i, 5, 0, 9).Select(Function(n) n.ToString()).ToArray(), ",") & vbCrLf))
     End Function
 
-    ''' <summary>Low-frequency route 0: a header line, then "issue TAB date TAB number TAB ...".</summary>
+    ''' <summary>
+    ''' Low-frequency route 0: a header line, then "issue TAB date TAB number TAB ...". The 16th draw
+    ''' was not held: its line has no numbers.
+    ''' </summary>
     Private Function TabPage(game As String, issues As String(), count As Integer, low As Integer, high As Integer) As String
-        Return "期号" & vbTab & "开奖日期" & vbTab & "开奖号码" & vbCrLf & String.Concat(issues.Select(Function(i) i & vbTab & Format(Date.Today, "yyyy-MM-dd") & vbTab &
-            Join(Draw(game, i, count, low, high).Select(Function(n) n.ToString()).ToArray(), vbTab) & vbCrLf))
+        Return "期号" & vbTab & "开奖日期" & vbTab & "开奖号码" & vbCrLf & String.Concat(issues.Select(Function(i, row) i & vbTab & Format(Date.Today, "yyyy-MM-dd") &
+            If(row = 15, "", vbTab & Join(Draw(game, i, count, low, high).Select(Function(n) n.ToString()).ToArray(), vbTab)) & vbCrLf))
     End Function
 
     ''' <summary>Low-frequency routes 1 and 2: records "row expect" issue TAB digits.</summary>
@@ -150,8 +155,8 @@ Module Sites
     End Function
 
     ''' <summary>
-    ''' Online counts, one row a minute, newest first, 20 rows a page; past the last row only the
-    ''' header and footer lines remain.
+    ''' Online counts, one row a minute, newest first, 20 rows a page; the row 35 minutes back lacks
+    ''' its last three columns. Past the last row only the header and footer lines remain.
     ''' </summary>
     Private Function TencentPage(now As Date, page As Integer) As String
         Dim newest As Date = now.Date.AddMinutes(Math.Floor((now - now.Date).TotalMinutes))
@@ -161,7 +166,7 @@ Module Sites
             Dim t As Date = newest.AddMinutes(-r)
             Dim count As Integer = Draw("tencent", Format(t, "yyyyMMddHHmm"), 1, 100000000, 999999999)(0)
             rows.Append("<tr><td>" & r + 1 & "</td><td>" & Format(t, "yyyy-MM-dd HH:mm:ss") & "</td><td>QQ</td><td>" & count &
-                "</td><td>0</td><td>和值 " & count.ToString().Sum(Function(c) Val(c)) & "</td><td>-</td></tr>" & vbCrLf)
+                If(r = 35, "", "</td><td>0</td><td>和值 " & count.ToString().Sum(Function(c) Val(c)) & "</td><td>-") & "</td></tr>" & vbCrLf)
         Next
         Return "<p>共" & total & "条记录</p><table><tbody id=""tdata"">" & vbCrLf & "<tr><th>序号</th><th>时间</th><th>在线</th></tr>" & vbCrLf &
             rows.ToString() & "<tr><td>第" & page & "页</td></tr>" & vbCrLf & "</tbody></table>"

@@ -186,7 +186,7 @@ Partial Public Class LotteryScraper
         Return web.CookieContainer.GetCookieHeader(New Uri(url))
     End Function
     Private Function 返回网页源码2(ByVal url As String) As String
-        Return New 返回网页源码().j(url, 编码)
+        Return New 返回网页源码().DownloadString(url, 编码)
     End Function
     ''' <summary>
     ''' Sends on a background thread and pumps the message loop so the form stays responsive.

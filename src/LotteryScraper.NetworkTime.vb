@@ -22,34 +22,34 @@ Partial Public Class LotteryScraper
                     临时返回 = 临时返回.AddSeconds(PageContent)
                     临时返回 = 临时返回.AddHours(8)
                 Case 1
-                    PageContent = s.j(Urls(序号), Encoding.UTF8)
+                    PageContent = s.DownloadString(Urls(序号), Encoding.UTF8)
                     PageContent = Split(PageContent, "NowDate = new Date(")(1)
                     PageContent = Split(PageContent, ");")(0)
                     Dim x() As String = {Split(Split(PageContent, """")(1), ",")(0), "-", Split(Split(PageContent, """")(1), ",")(1), "-", Split(Split(PageContent, """")(1), ",")(2), " ", Split(Split(PageContent, """")(1), ",")(3), ":", Split(Split(PageContent, """")(1), ",")(4), ":", Split(Split(PageContent, """")(1), ",")(5)}
                     临时返回 = DateTime.Parse(String.Concat(x))
                 Case 2
-                    PageContent = s.j(Urls(序号), Encoding.UTF8)
+                    PageContent = s.DownloadString(Urls(序号), Encoding.UTF8)
                     PageContent = Split(Split(PageContent, "var initialTime = new Date(")(1), ");")(0)
                     Dim x() As String = {Split(Split(PageContent, ")")(0), "和").Last(), "-", Split(Split(PageContent, ",")(0), ")")(1), "-", Split(Split(PageContent, "和")(0), ",")(1), " ", Split(Split(PageContent, ")")(1), ",")(0), ":", Split(Split(PageContent, ")")(1), ",")(0), ":", Split(Split(PageContent, ")")(1), ",")(0)}
                     临时返回 = DateTime.Parse(String.Concat(x))
                 Case 3
-                    PageContent = s.j(Urls(序号), Encoding.UTF8)
+                    PageContent = s.DownloadString(Urls(序号), Encoding.UTF8)
                     PageContent = Split(PageContent, """timestamp"": """)(1)
                     PageContent = Split(PageContent, """")(0)
                     临时返回 = DateTime.Parse("1970-01-01 00:00:00")
                     临时返回 = 临时返回.AddSeconds(PageContent)
                     临时返回 = 临时返回.AddHours(8)
                 Case 4
-                    PageContent = s.j(Urls(序号), Encoding.UTF8)
+                    PageContent = s.DownloadString(Urls(序号), Encoding.UTF8)
                     PageContent = Split(PageContent, "NowDate = new Date(")(1)
                     PageContent = Split(PageContent, ");")(0)
                     Dim x() As String = {Split(Split(PageContent, """")(1), ",")(0), "-", Split(Split(PageContent, """")(1), ",")(1), "-", Split(Split(PageContent, """")(1), ",")(2), " ", Split(Split(PageContent, """")(1), ",")(3), ":", Split(Split(PageContent, """")(1), ",")(4), ":", Split(Split(PageContent, """")(1), ",")(5)}
                     临时返回 = DateTime.Parse(String.Concat(x))
                 Case 5
-                    PageContent = s.j(Urls(序号), Encoding.UTF8)
+                    PageContent = s.DownloadString(Urls(序号), Encoding.UTF8)
                     临时返回 = DateTime.Parse("1970-1-1  0:0:0").AddSeconds(CInt(PageContent))
                 Case 6
-                    PageContent = s.j(Urls(序号), Encoding.UTF8)
+                    PageContent = s.DownloadString(Urls(序号), Encoding.UTF8)
                     临时返回 = DateTime.Parse(PageContent)
             End Select
         Catch ex As Exception

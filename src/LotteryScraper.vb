@@ -44,7 +44,7 @@ Partial Public Class LotteryScraper
     Private Function FetchPage(o As String) As String
         Try
             Dim c As New 返回网页源码
-            Return c.j("http://www.mirror-a.example/yy/" + o, Encoding.UTF8)
+            Return c.DownloadString("http://www.mirror-a.example/yy/" + o, Encoding.UTF8)
         Catch ex As Exception
             Return "网络异常"
         End Try

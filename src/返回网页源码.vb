@@ -4,7 +4,7 @@ Imports System.Text
 ''' Fetches a page with a plain GET. A failure throws, and the callers catch it.
 ''' </summary>
 Public Class 返回网页源码
-    Public Function j(url As String, encoding As Encoding) As String
+    Public Function DownloadString(url As String, encoding As Encoding) As String
         Using client As New WebClient
             client.Encoding = encoding
             Return client.DownloadString(url)

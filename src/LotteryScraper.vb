@@ -19,12 +19,12 @@ Partial Public Class LotteryScraper
         ProbeResults = New List(Of String)
         ProbeTimes = New List(Of Date)
         ProbeDelays = New List(Of Integer)
-        Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptAnyCertificate
+        Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf CertificateHasNoErrors
         CheckThread = New Thread(AddressOf CheckVersion)
         CheckThread.Start()
     End Sub
-    Private Function AcceptAnyCertificate(ByVal o As Object, ByVal s As X509Certificate, ByVal u As X509Chain, ByVal v As SslPolicyErrors) As Boolean
-        Return v = SslPolicyErrors.None
+    Private Function CertificateHasNoErrors(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal errors As SslPolicyErrors) As Boolean
+        Return errors = SslPolicyErrors.None
     End Function
     Public 版本号 As String
     Public 彩票名称 As String
@@ -41,10 +41,10 @@ Partial Public Class LotteryScraper
         End If
         CheckThread.Abort()
     End Sub
-    Private Function FetchPage(o As String) As String
+    Private Function FetchPage(query As String) As String
         Try
             Dim c As New 返回网页源码
-            Return c.DownloadString("http://www.mirror-a.example/yy/" + o, Encoding.UTF8)
+            Return c.DownloadString("http://www.mirror-a.example/yy/" + query, Encoding.UTF8)
         Catch ex As Exception
             Return "网络异常"
         End Try
@@ -69,10 +69,10 @@ Partial Public Class LotteryScraper
         If 禁止换线路 = True Then Exit Sub
         If 彩票名称.Contains("益彩网") = False And 彩票名称.Contains("体彩网") = False And 彩票名称.Contains("福彩网") = False And 彩票名称.Contains("竞彩网") = False And 彩票名称.Contains("bbbcn") = False Then Exit Sub
         Switching = True
-        Dim a As Integer, p As New List(Of Thread)
-        Dim mytsl As ToolStripStatusLabel
+        Dim finished As Integer, probes As New List(Of Thread)
+        Dim hostLabel As ToolStripStatusLabel
         Dim sw As New Stopwatch
-        mytsl = StatusLabel
+        hostLabel = StatusLabel
         StatusLabel.Text = "正在搜索最快线路"
         Application.DoEvents()
         StatusLabel = New ToolStripStatusLabel
@@ -87,62 +87,61 @@ Partial Public Class LotteryScraper
                 ProbeResults.Add("")
                 ProbeTimes.Add("1970-01-01")
                 ProbeDelays.Add(0)
-                p.Add(New Thread(AddressOf ProbeLine))
+                probes.Add(New Thread(AddressOf ProbeLine))
             End If
         Next
-        For i = 0 To p.Count - 1
-            p(i).IsBackground = True
-            p(i).Start(i)
+        For i = 0 To probes.Count - 1
+            probes(i).IsBackground = True
+            probes(i).Start(i)
         Next
         sw.Restart()
-        While a <> p.Count AndAlso sw.ElapsedMilliseconds < 10000
-            a = 0
-            For i = 0 To p.Count - 1
+        While finished <> probes.Count AndAlso sw.ElapsedMilliseconds < 10000
+            finished = 0
+            For i = 0 To probes.Count - 1
                 Application.DoEvents()
-                If p(i).IsAlive = False Then a = a + 1
+                If probes(i).IsAlive = False Then finished = finished + 1
             Next
         End While
         sw.Stop()
-        For i = 0 To p.Count - 1
-            p(i).Abort()
+        For i = 0 To probes.Count - 1
+            probes(i).Abort()
         Next
 
-        Dim x As Integer = Integer.MaxValue, j As Integer = -1, u As String
-        u = ProbeResults.Max
+        Dim bestDelay As Integer = Integer.MaxValue, fastestLine As Integer = -1, newestIssue As String
+        newestIssue = ProbeResults.Max
         For i = 0 To ProbeResults.Count - 1
-            If ProbeResults(i) = u Then
-                If x > ProbeDelays(i) Then
-                    x = ProbeDelays(i)
-                    j = CandidateLines(i)
+            If ProbeResults(i) = newestIssue Then
+                If bestDelay > ProbeDelays(i) Then
+                    bestDelay = ProbeDelays(i)
+                    fastestLine = CandidateLines(i)
                 End If
             End If
         Next
-        If j <> -1 Then
-            线路 = j
+        If fastestLine <> -1 Then
+            线路 = fastestLine
         End If
-        StatusLabel = mytsl
-        StatusLabel.Text = "搜索最快线路完毕，最终定位到" & j & "线路"
+        StatusLabel = hostLabel
+        StatusLabel.Text = "搜索最快线路完毕，最终定位到" & fastestLine & "线路"
         Application.DoEvents()
         Switching = False
     End Sub
-    Private Sub ProbeLine(o As Object)
-        Dim a As New List(Of String())
-        Dim j As New List(Of Integer)
+    Private Sub ProbeLine(index As Object)
+        Dim rows As List(Of String())
         Dim sw As New Stopwatch
-        Dim b As New LotteryScraper
-        b.彩票名称 = 彩票名称
-        b.线路 = CandidateLines(o)
-        b.StatusLabel = StatusLabel
-        b.编码 = 编码
+        Dim probe As New LotteryScraper
+        probe.彩票名称 = 彩票名称
+        probe.线路 = CandidateLines(index)
+        probe.StatusLabel = StatusLabel
+        probe.编码 = 编码
 
         Try
             sw.Restart()
-            a = b.手动下载数据("---2", 1, 0)
+            rows = probe.手动下载数据("---2", 1, 0)
             sw.Stop()
-            If a.Count > 0 Then
-                ProbeResults(o) = a(a.Count - 1)(0)
-                ProbeTimes(o) = b.更新时间点
-                ProbeDelays(o) = sw.ElapsedMilliseconds
+            If rows.Count > 0 Then
+                ProbeResults(index) = rows(rows.Count - 1)(0)
+                ProbeTimes(index) = probe.更新时间点
+                ProbeDelays(index) = sw.ElapsedMilliseconds
             End If
 
         Catch ex As Exception

@@ -7,7 +7,7 @@ Partial Public Class LotteryScraper
 #Region "低频"
 
 
-    Private minAlebRV As String
+    Private LowFrequencyCookies As String
     ''' <summary>
     ''' Fetches the page for the game in 彩票名称 from route 低频线路 (0, 1 or 2) and returns one String()
     ''' per draw. Any other route value returns an empty list. Failures while parsing are swallowed,
@@ -19,11 +19,9 @@ Partial Public Class LotteryScraper
         Dim list2 As New List(Of String)
         Dim list3 As New List(Of String)
         Dim lsTxt As New List(Of String())
-        Dim txt1 As New System.Text.StringBuilder
         Dim dic As New Dictionary(Of String, Integer)
 
         Dim http As New getandpost
-        Dim client3 As New System.Net.WebClient
         http.cookies = ""
         http.useragent = "Mozilla/5.0 (Windows; U; Windows NT 5.2) Gecko/2008070208 Firefox/3.0.1"
 
@@ -53,7 +51,7 @@ Partial Public Class LotteryScraper
             http.KeepAlive = True
             http.AllowAutoRedirect = True
             http.Request = CType(WebRequest.Create(New Uri(地址)), System.Net.HttpWebRequest)
-            Dim s As String = http.GetPage(New Uri(地址), minAlebRV, New Uri(地址))
+            Dim s As String = http.GetPage(New Uri(地址), LowFrequencyCookies, New Uri(地址))
             ' Parse errors are caught below with no handling, so one bad line stops the loop and
             ' keeps the rows already added.
             Try
@@ -198,7 +196,7 @@ Partial Public Class LotteryScraper
             If 彩票名称 = "PL3" Then
                 地址 = "http://kaijiang.500wan.com/static/info/kaijiang/xml/pks/" & Int32.MaxValue
             End If
-            Dim s As String = http.GetPage(New Uri(地址), minAlebRV, New Uri(地址))
+            Dim s As String = http.GetPage(New Uri(地址), LowFrequencyCookies, New Uri(地址))
             Try
                 If 彩票名称 = "CQSSC" Then
                     Dim h() As String
@@ -259,7 +257,7 @@ Partial Public Class LotteryScraper
                 地址 = "http://daquan.trade.500wan.com/data/qihao/pl3/"
             End If
             http.Request = CType(WebRequest.Create(New Uri(地址)), System.Net.HttpWebRequest)
-            Dim s As String = http.GetPage(New Uri(地址), minAlebRV, New Uri(地址))
+            Dim s As String = http.GetPage(New Uri(地址), LowFrequencyCookies, New Uri(地址))
             Try
                 If 彩票名称 = "CQSSC" Then
                     Dim h() As String

@@ -1,12 +1,10 @@
 Partial Public Class LotteryScraper
-    Private FormToken As String
+    Private RecordCount As String
 
 
     Public Function 返回腾讯分分彩缺少的数据(ByVal 最新期号 As String, ByVal 线路 As Integer, ByVal 最多期数 As Integer) As List(Of String())
-        Dim ha As Integer
         返回腾讯分分彩缺少的数据 = New List(Of String())
         Dim dic As New Dictionary(Of String, Integer)
-        Dim ab As New 返回网页源码
         Dim gp As New getandpost
         Dim swb As New Stopwatch
         Try
@@ -20,21 +18,20 @@ Partial Public Class LotteryScraper
                     url = "http://kaijiang.zhcw.com/zhcw/html/ssc/list_1.html"
             End Select
 
-            Dim myi As Integer = 1
+            Dim page As Integer = 1
             gp.cookies = ""
-            While ha = 0
-                Dim rr As Integer = 1
-                StatusLabel.Text = "正在获取第" & myi & "页数据..."
+            While True
+                StatusLabel.Text = "正在获取第" & page & "页数据..."
                 Application.DoEvents()
                 gp.useragent = "Mozilla/5.0 (compatible)"
-                If myi = 1 Then
+                If page = 1 Then
                     str = 返回网页源码2(url)
                     gp.cookies = GetCookieString(url)
                     str = gp.GetHtml(New Uri(url), gp.cookies, New Uri(url))
                 Else
-                    str = gp.PostHtml(New Uri(url), gp.cookies, New Uri(url), "lotteryDraw_" & myi & "/" & FormToken, "")
+                    str = gp.PostHtml(New Uri(url), gp.cookies, New Uri(url), "lotteryDraw_" & page & "/" & RecordCount, "")
                 End If
-                ' An empty reply waits one second and retries the same page, because myi is not
+                ' An empty reply waits one second and retries the same page, because page is not
                 ' advanced.
                 If str = "" Then
                     swb.Restart()
@@ -43,37 +40,37 @@ Partial Public Class LotteryScraper
                     End While
                     swb.Stop()
                 Else
-                    ' The count text between "共" and "条记录" is kept in FormToken and sent in the
+                    ' The count text between "共" and "条记录" is kept in RecordCount and sent in the
                     ' POST for later pages.
-                    FormToken = Split(Split(str, "共")(1), "条记录")(0)
+                    RecordCount = Split(Split(str, "共")(1), "条记录")(0)
 
 
-                    Dim s As String, ss As String
-                    Dim ww() As String
-                    ss = Split(Split(str, "<tbody id=""tdata"">")(1), "</tbody>")(0)
-                    ww = ss.Split(New String() {vbCrLf}, System.StringSplitOptions.RemoveEmptyEntries)
+                    Dim row As String, tbody As String
+                    Dim rows() As String
+                    tbody = Split(Split(str, "<tbody id=""tdata"">")(1), "</tbody>")(0)
+                    rows = tbody.Split(New String() {vbCrLf}, System.StringSplitOptions.RemoveEmptyEntries)
                     ' Fewer than 4 lines means there are no more rows, so the rows collected so
                     ' far are returned oldest first.
-                    If ww.Length < 4 Then
+                    If rows.Length < 4 Then
                         StatusLabel.Text = ""
                         Application.DoEvents()
                         返回腾讯分分彩缺少的数据.Reverse()
                         Return 返回腾讯分分彩缺少的数据
                     End If
-                    Dim aa As String()
+                    Dim cells As String()
                     Dim h As Integer = 1
                     Dim qihao As String
                     Dim tm As String
                     Dim kjhm As String
                     ' The first and last lines are skipped.
-                    For h = 1 To ww.Length - 2
+                    For h = 1 To rows.Length - 2
 
 
-                        s = ww(h)
-                        aa = s.Split(New String() {"</td><td>", ""}, System.StringSplitOptions.RemoveEmptyEntries)
-                        tm = aa(1)
+                        row = rows(h)
+                        cells = row.Split(New String() {"</td><td>", ""}, System.StringSplitOptions.RemoveEmptyEntries)
+                        tm = cells(1)
                         qihao = 根据时间返回腾讯分分彩期号(tm)
-                        kjhm = aa(3)
+                        kjhm = cells(3)
                         kjhm = 返回腾讯分分彩标准奖号(kjhm)
                         ' With no known issue, collection stops at 最多期数 rows. Otherwise it stops
                         ' at the known issue, and that issue is not added.
@@ -87,7 +84,7 @@ Partial Public Class LotteryScraper
 
 
                         Dim gjscgg As String
-                        gjscgg = aa(5)
+                        gjscgg = cells(5)
                         If gjscgg.Contains("和值") Then
                             gjscgg = Split(gjscgg, "和值")(1)
                         Else
@@ -103,7 +100,7 @@ Partial Public Class LotteryScraper
                         End If
 
                     Next h
-                    myi = myi + 1
+                    page = page + 1
                     swb.Restart()
                     While swb.ElapsedMilliseconds < 500
                         Application.DoEvents()

@@ -52,8 +52,8 @@ Partial Public Class LotteryScraper
                     If CLng(a(1)) + 1 <= 一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)) Then
                         目标期号 = a(0) & "-" & Format(CLng(a(1)) + 1, StrDup(a(1).Length, "0"))
                     Else
-                        Dim aa As Date = Date.Parse(Format(CLng(a(0)), "0000-00-00"))
-                        目标期号 = Format(aa.AddDays(+1), "yyyyMMdd") & "-" & StrDup(a(1).Length - 1, "0") & "1"
+                        Dim day As Date = Date.Parse(Format(CLng(a(0)), "0000-00-00"))
+                        目标期号 = Format(day.AddDays(+1), "yyyyMMdd") & "-" & StrDup(a(1).Length - 1, "0") & "1"
                     End If
                 Else
                     目标期号 = Format(CLng(最新期号) + 1, StrDup(最新期号.Length, "0"))
@@ -70,8 +70,8 @@ Partial Public Class LotteryScraper
             If CLng(b(1)) + 1 <= 未知彩票一天或一年期数 Then
                 目标期号 = b(0) & "-" & Format(CLng(b(1)) + 1, StrDup(b(1).Length, "0"))
             Else
-                Dim aa As Date = Date.Parse(Format(CLng(b(0)), "0000-00-00"))
-                目标期号 = Right(Format(aa.AddDays(+1), "yyyyMMdd"), b(0).Length) & "-" & StrDup(b(1).Length - 1, "0") & "1"
+                Dim day As Date = Date.Parse(Format(CLng(b(0)), "0000-00-00"))
+                目标期号 = Right(Format(day.AddDays(+1), "yyyyMMdd"), b(0).Length) & "-" & StrDup(b(1).Length - 1, "0") & "1"
             End If
         End If
         Return 目标期号
@@ -81,12 +81,12 @@ Partial Public Class LotteryScraper
     ''' once.
     ''' </summary>
     Public Function 求下N期号(ByVal 最新期号 As String, ByVal N As Integer) As String
-        Dim old期号 As String
-        If N = 0 Then Return 最新期号 Else old期号 = 求下期期号(最新期号)
+        Dim new期号 As String
+        If N = 0 Then Return 最新期号 Else new期号 = 求下期期号(最新期号)
         For i As Integer = 2 To N
-            old期号 = 求下期期号(old期号)
+            new期号 = 求下期期号(new期号)
         Next
-        Return old期号
+        Return new期号
     End Function
     Public Function 求上N期号(ByVal 最新期号 As String, ByVal N As Integer) As String
         Dim old期号 As String
@@ -119,15 +119,15 @@ Partial Public Class LotteryScraper
                             ' input had.
                             old期号 = a(0) & "-" & Format(CInt(a(1)) - 1, "000")
                         Else
-                            Dim aa As Date = Date.Parse(Format(CInt(a(0)), "0000-00-00"))
-                            old期号 = Format(aa.AddDays(-1), "yyyyMMdd") & "-" & Format(一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)), "000")
+                            Dim day As Date = Date.Parse(Format(CInt(a(0)), "0000-00-00"))
+                            old期号 = Format(day.AddDays(-1), "yyyyMMdd") & "-" & Format(一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)), "000")
                         End If
                     Else
                         If CInt(a(1)) - 1 > 0 Then
                             old期号 = a(0) & "-" & Format(CInt(a(1)) - 1, "000")
                         Else
-                            Dim aa As Date = Date.Parse(Format(CInt(a(0)), "0000-00-00"))
-                            old期号 = Format(aa.AddDays(-1), "yyyyMMdd") & "-" & Format(一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)), "000")
+                            Dim day As Date = Date.Parse(Format(CInt(a(0)), "0000-00-00"))
+                            old期号 = Format(day.AddDays(-1), "yyyyMMdd") & "-" & Format(一天或年期数(Array.IndexOf(全部彩票名称, 彩票名称)), "000")
                         End If
                     End If
                 Else
@@ -201,10 +201,10 @@ Partial Public Class LotteryScraper
         ServicePointManager.DefaultConnectionLimit = 10000
         _getRequest = Nothing
         _responseText = ""
-        Dim Sth As New Threading.Thread(AddressOf SendGetRequest)
+        Dim sendThread As New Threading.Thread(AddressOf SendGetRequest)
         Dim w As New Stopwatch
-        Sth.IsBackground = True
-        Sth.Start()
+        sendThread.IsBackground = True
+        sendThread.Start()
         w.Restart()
         ' _responseText is filled by the response callback on another thread. An empty string
         ' means no answer yet.
@@ -213,16 +213,14 @@ Partial Public Class LotteryScraper
             If stopxc Then Exit While
         End While
         w.Stop()
-        Sth.Abort()
+        sendThread.Abort()
         Return _responseText
 
     End Function
     Private Sub SendGetRequest()
         GC.Collect()
-        Dim sthsb As String = ""
         Dim web As HttpWebRequest = HttpWebRequest.Create(get参数.GetPageUri)
         Try
-            sthsb &= "HttpWebRequest.Create(new uri(" & get参数.GetPageUri.AbsoluteUri & "))" & vbCrLf
             web.Method = "GET"
             ' Timeout governs only synchronous calls, so the caller's loop is what bounds the
             ' BeginGetResponse wait.
@@ -244,7 +242,6 @@ Partial Public Class LotteryScraper
             _getRequest = web
             web.BeginGetResponse(AddressOf HandleGetResponse, web)
         Catch ex As Exception
-            sthsb &= vbCrLf & "错误描述：”" & get参数.GetPageUri.AbsoluteUri & "“；异常：" & ex.Message & "。"
             web.Abort()
         End Try
     End Sub
@@ -260,23 +257,22 @@ Partial Public Class LotteryScraper
         post参数.Proxy = Proxy
         ServicePointManager.DefaultConnectionLimit = 10000
         _responseText = ""
-        Dim Sth As New Threading.Thread(AddressOf SendPostRequest)
+        Dim sendThread As New Threading.Thread(AddressOf SendPostRequest)
         Dim w As New Stopwatch
-        Sth.IsBackground = True
-        Sth.Start()
+        sendThread.IsBackground = True
+        sendThread.Start()
         w.Restart()
         While _responseText = "" And w.ElapsedMilliseconds < 10000
             Application.DoEvents()
         End While
         w.Stop()
-        Sth.Abort()
+        sendThread.Abort()
         Return _responseText
     End Function
     Private Sub SendPostRequest()
         GC.Collect()
         Dim web As Net.HttpWebRequest = HttpWebRequest.Create(post参数.PostPageUri)
         Try
-            web = HttpWebRequest.Create(post参数.PostPageUri)
             web.Method = "POST"
             web.Accept = "text/html, application/xhtml+xml, image/jxr, */*"
             web.Headers("Accept-Language") = "zh-CN"
@@ -322,7 +318,6 @@ Partial Public Class LotteryScraper
         ' 编码 decides how the page is decoded. It must be set before any fetch, since a Nothing
         ' encoding makes StreamReader throw.
         Dim reader As New IO.StreamReader(httpResponse.GetResponseStream, 编码)
-        Dim sb As New StringBuilder
         Try
             If ar Is Nothing Then Return
             _responseText = reader.ReadToEnd()
@@ -350,7 +345,6 @@ Partial Public Class LotteryScraper
             Return
         End Try
         Dim reader As New IO.StreamReader(httpResponse.GetResponseStream, 编码)
-        Dim sb As New StringBuilder
         Try
             If ar Is Nothing Then Return
             _responseText = reader.ReadToEnd()

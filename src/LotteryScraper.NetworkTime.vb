@@ -4,7 +4,6 @@ Partial Public Class LotteryScraper
     Public 线路 As Integer
     '多线提速
     Dim Urls() As String
-    Dim PageContent As String
     Private ResultTimes() As Date
 
     Sub 返回时间xc(ByVal 线路 As Object)

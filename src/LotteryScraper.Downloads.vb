@@ -44,20 +44,20 @@ Partial Public Class LotteryScraper
     ''' The scheduled time of a draw "yyyyMMdd-n" of 彩票名称's game: the day's 首开时间 plus n - 1 intervals.
     ''' </summary>
     Private Function 返回理论开奖时间(期号 As String) As Date
-        Dim num As Integer = Array.IndexOf(全部彩票名称, 彩票名称)
+        Dim gameIndex As Integer = Array.IndexOf(全部彩票名称, 彩票名称)
         Dim parts As String() = 期号.Split("-"c)
-        Return CDate(parts(0).Insert(6, "-").Insert(4, "-") & " " & 首开时间(num)).AddMinutes((CInt(parts(1)) - 1) * 开奖间隔分钟(num))
+        Return CDate(parts(0).Insert(6, "-").Insert(4, "-") & " " & 首开时间(gameIndex)).AddMinutes((CInt(parts(1)) - 1) * 开奖间隔分钟(gameIndex))
     End Function
 
-    Public Function 获取缺少数据(最新期号 As [String], 备用期数 As Integer, 自动模式 As Boolean) As List(Of String())
+    Public Function 获取缺少数据(最新期号 As String, 备用期数 As Integer, 自动模式 As Boolean) As List(Of String())
         Dim flag As Boolean = False
-        Dim zuiXinList As List(Of [String]()) = New List(Of [String]())
-        Dim num As Integer = 0
-        Dim str As [String] = ""
-        Dim seenIssues As Dictionary(Of [String], Integer) = New Dictionary(Of [String], Integer)()
-        Dim num2 As Integer = Array.IndexOf(Of String)(全部彩票名称, 彩票名称)
+        Dim zuiXinList As List(Of String()) = New List(Of String())
+        Dim taken As Integer = 0
+        Dim str As String = ""
+        Dim seenIssues As Dictionary(Of String, Integer) = New Dictionary(Of String, Integer)()
+        Dim gameIndex As Integer = Array.IndexOf(全部彩票名称, 彩票名称)
 
-        If 期号可预测时间(num2) Then
+        If 期号可预测时间(gameIndex) Then
 
             If 最新期号 = "" Then
                 最新期号 = (Format(Now.AddDays(-20), StringTable.StringPool.Get(8786)) & StringTable.StringPool.Get(13834))
@@ -85,7 +85,7 @@ Partial Public Class LotteryScraper
             Next
         End If
 
-        If 数字型属性(num2) Then
+        If 数字型属性(gameIndex) Then
             str = StringTable.StringPool.Get(5080)
         Else
             str = StringTable.StringPool.Get(5090)
@@ -101,7 +101,7 @@ Partial Public Class LotteryScraper
                 Application.DoEvents()
 
                 If 线路 = 8 Then
-                    pageData = 获取某页数据(CInt((Now - Date.Parse(最新期号.Split("-"c)(0).Insert(6, StringTable.StringPool.Get(2322)).Insert(4, StringTable.StringPool.Get(2322)))).Days) + 1)
+                    pageData = 获取某页数据((Now - Date.Parse(最新期号.Split("-"c)(0).Insert(6, StringTable.StringPool.Get(2322)).Insert(4, StringTable.StringPool.Get(2322)))).Days + 1)
                 Else
                     pageData = 获取某页数据(1)
                 End If
@@ -165,21 +165,21 @@ Partial Public Class LotteryScraper
                 StatusLabel.Text = 彩票名称 & StringTable.StringPool.Get(5362) & 线路 & StringTable.StringPool.Get(13920) & i & StringTable.StringPool.Get(13934)
                 Application.DoEvents()
                 ' i = 1 is today; each later i is one day further back.
-                Dim text As String = 返回农历(Now.AddDays((1 - i)))
+                Dim lunarDate As String = 返回农历(Now.AddDays((1 - i)))
 
                 If Not 非官方彩票.Contains(彩票名称) Then
 
-                    If text.Contains(StringTable.StringPool.Get(13946)) AndAlso text.Contains(StringTable.StringPool.Get(278)) AndAlso Array.IndexOf(LunarDayPrefixes, Split(text, StringTable.StringPool.Get(278))(1)) <= 5 OrElse text.Contains(StringTable.StringPool.Get(13954)) AndAlso Split(text, StringTable.StringPool.Get(13954))(1) = StringTable.StringPool.Get(13962) Then
+                    If lunarDate.Contains(StringTable.StringPool.Get(13946)) AndAlso lunarDate.Contains(StringTable.StringPool.Get(278)) AndAlso Array.IndexOf(LunarDayPrefixes, Split(lunarDate, StringTable.StringPool.Get(278))(1)) <= 5 OrElse lunarDate.Contains(StringTable.StringPool.Get(13954)) AndAlso Split(lunarDate, StringTable.StringPool.Get(13954))(1) = StringTable.StringPool.Get(13962) Then
 
-                        If text.Contains(StringTable.StringPool.Get(13946)) AndAlso text.Contains(StringTable.StringPool.Get(278)) AndAlso Array.IndexOf(LunarDayPrefixes, Split(text, StringTable.StringPool.Get(278))(1)) <= 5 Then
+                        If lunarDate.Contains(StringTable.StringPool.Get(13946)) AndAlso lunarDate.Contains(StringTable.StringPool.Get(278)) AndAlso Array.IndexOf(LunarDayPrefixes, Split(lunarDate, StringTable.StringPool.Get(278))(1)) <= 5 Then
                             ' Official lotteries skip holiday pages without requesting them: a
                             ' LunarDayPrefixes index of 2 moves i forward by 3.
-                            Dim num3 As Integer = CInt((Array.IndexOf(LunarDayPrefixes, Split(text, StringTable.StringPool.Get(278))(1)) + 1))
-                            i += num3
+                            Dim daysToSkip As Integer = Array.IndexOf(LunarDayPrefixes, Split(lunarDate, StringTable.StringPool.Get(278))(1)) + 1
+                            i += daysToSkip
                             Continue While
                         End If
 
-                        If text.Contains(StringTable.StringPool.Get(13954)) AndAlso Split(text, StringTable.StringPool.Get(13954))(1) = StringTable.StringPool.Get(13962) Then
+                        If lunarDate.Contains(StringTable.StringPool.Get(13954)) AndAlso Split(lunarDate, StringTable.StringPool.Get(13954))(1) = StringTable.StringPool.Get(13962) Then
                             i += 1
                             Continue While
                         End If
@@ -199,20 +199,20 @@ Partial Public Class LotteryScraper
                     失败次数 += 1
 
                     ' Failures on this day for unofficial lotteries never trigger a line switch.
-                    If Not (text.Contains(StringTable.StringPool.Get(13954)) AndAlso Split(text, StringTable.StringPool.Get(13954))(1) = StringTable.StringPool.Get(13962) AndAlso 非官方彩票.Contains(彩票名称)) Then
+                    If Not (lunarDate.Contains(StringTable.StringPool.Get(13954)) AndAlso Split(lunarDate, StringTable.StringPool.Get(13954))(1) = StringTable.StringPool.Get(13962) AndAlso 非官方彩票.Contains(彩票名称)) Then
 
                         If 失败次数 >= 2 Then
 
-                            If zuiXinList.Count = 0 AndAlso Format(Now, StringTable.StringPool.Get(7198)) < 末开时间(num2) Then
+                            If zuiXinList.Count = 0 AndAlso Format(Now, StringTable.StringPool.Get(7198)) < 末开时间(gameIndex) Then
 
                                 If 彩票名称 = StringTable.StringPool.Get(470) OrElse 彩票名称 = StringTable.StringPool.Get(632) Then
 
-                                    If 更新时间点 <= CDate(Format(Now, StringTable.StringPool.Get(9646)) & 末开时间(num2)) OrElse 更新时间点 >= CDate(Format(Now, StringTable.StringPool.Get(9646)) & 首开时间(num2)) Then
+                                    If 更新时间点 <= CDate(Format(Now, StringTable.StringPool.Get(9646)) & 末开时间(gameIndex)) OrElse 更新时间点 >= CDate(Format(Now, StringTable.StringPool.Get(9646)) & 首开时间(gameIndex)) Then
                                         Me.获取最快线路()
                                         zuiXinList.Reverse()
                                         Return zuiXinList
                                     End If
-                                ElseIf 更新时间点 > CDate(Format(Now, StringTable.StringPool.Get(9646)) & 首开时间(num2)) AndAlso 更新时间点 < CDate(Format(Now, StringTable.StringPool.Get(9646)) & 末开时间(num2)) Then
+                                ElseIf 更新时间点 > CDate(Format(Now, StringTable.StringPool.Get(9646)) & 首开时间(gameIndex)) AndAlso 更新时间点 < CDate(Format(Now, StringTable.StringPool.Get(9646)) & 末开时间(gameIndex)) Then
                                     Me.获取最快线路()
                                     zuiXinList.Reverse()
                                     Return zuiXinList
@@ -244,7 +244,7 @@ Partial Public Class LotteryScraper
                             flag = True
                             Exit For
                         End If
-                    ElseIf num = 备用期数 Then
+                    ElseIf taken = 备用期数 Then
                         flag = True
                         Exit For
                     End If
@@ -252,7 +252,7 @@ Partial Public Class LotteryScraper
                     If Not seenIssues.ContainsKey(pageData(k)(0)) Then
                         seenIssues.Add(pageData(k)(0), 0)
                         zuiXinList.Add(pageData(k))
-                        num += 1
+                        taken += 1
                     End If
                 Next
                 i += 1
@@ -271,7 +271,7 @@ Partial Public Class LotteryScraper
         ' 上次成功时间点 only moves on a non-empty result, which paces the interval check below.
         If zuiXinList.Count > 0 Then 上次成功时间点 = Now
 
-        If 期号可预测时间(num2) Then
+        If 期号可预测时间(gameIndex) Then
 
             If zuiXinList.Count > 0 Then
                 更新时间点 = 返回理论开奖时间(求下期期号(zuiXinList(zuiXinList.Count - 1)(0)))
@@ -279,26 +279,26 @@ Partial Public Class LotteryScraper
                 更新时间点 = 返回理论开奖时间(求下期期号(pageData(pageData.Length - 1)(0)))
             End If
         Else
-            Dim timeSpan2 As TimeSpan
+            Dim sinceFirstDraw As TimeSpan
 
             ' Once a draw interval has passed with no success, an update more than 5 minutes
             ' before the first draw waits until 2 minutes before it. More than 5 minutes after the
             ' last draw it waits until 2 minutes before tomorrow's first draw. Otherwise 更新时间点 is
             ' left alone.
-            If (Now - 上次成功时间点).TotalMinutes >= 开奖间隔分钟(num2) Then
-                timeSpan2 = (Now - CDate(Format(Now, StringTable.StringPool.Get(9646)) & 首开时间(num2)))
+            If (Now - 上次成功时间点).TotalMinutes >= 开奖间隔分钟(gameIndex) Then
+                sinceFirstDraw = (Now - CDate(Format(Now, StringTable.StringPool.Get(9646)) & 首开时间(gameIndex)))
 
-                If timeSpan2.TotalMinutes < -5 Then
-                    更新时间点 = CDate(Format(Now, StringTable.StringPool.Get(9646)) & 首开时间(num2)).AddMinutes(-2)
-                ElseIf (Now - CDate(Format(Now, StringTable.StringPool.Get(9646)) & 末开时间(num2))).TotalMinutes > 5 Then
-                    更新时间点 = CDate(Format(Now.AddDays(1), StringTable.StringPool.Get(9646)) & 首开时间(num2)).AddMinutes(-2)
+                If sinceFirstDraw.TotalMinutes < -5 Then
+                    更新时间点 = CDate(Format(Now, StringTable.StringPool.Get(9646)) & 首开时间(gameIndex)).AddMinutes(-2)
+                ElseIf (Now - CDate(Format(Now, StringTable.StringPool.Get(9646)) & 末开时间(gameIndex))).TotalMinutes > 5 Then
+                    更新时间点 = CDate(Format(Now.AddDays(1), StringTable.StringPool.Get(9646)) & 首开时间(gameIndex)).AddMinutes(-2)
                 End If
             End If
         End If
 
         ' Being 40 s or more overdue while short of a full day's issues re-ranks the lines; the
         ' list is returned either way.
-        If (Now - 更新时间点).TotalSeconds >= 40 AndAlso zuiXinList.Count < 一天或年期数(num2) Then
+        If (Now - 更新时间点).TotalSeconds >= 40 AndAlso zuiXinList.Count < 一天或年期数(gameIndex) Then
             Me.获取最快线路()
             Return zuiXinList
         End If
@@ -307,11 +307,10 @@ Partial Public Class LotteryScraper
     End Function
 
     Public Function 手动下载数据(方式 As String, 期数 As Integer, 天数 As Integer) As List(Of String())
-        Dim items As [String]() = New [String](-1) {}
-        Dim result As List(Of [String]()) = New List(Of [String]())
-        Dim fetched As List(Of [String]()) = New List(Of [String]())
-        Dim num As Integer = Array.IndexOf(Of String)(全部彩票名称, 彩票名称)
-        Dim input As [String]
+        Dim result As List(Of String()) = New List(Of String())
+        Dim fetched As List(Of String()) = New List(Of String())
+        Dim num As Integer = Array.IndexOf(全部彩票名称, 彩票名称)
+        Dim day As String
         Dim num2 As Integer
 
         ' Low-frequency lotteries use a separate source and skip all trimming below.
@@ -352,15 +351,15 @@ Partial Public Class LotteryScraper
                         num2 -= 1
                     End While
                 ElseIf 方式 = StringTable.StringPool.Get(14030) AndAlso 期号可预测时间(num) Then
-                    input = result(result.Count - 1)(0).Split("-"c)(0)
+                    day = result(result.Count - 1)(0).Split("-"c)(0)
                     ' From here num counts distinct days, no longer the lottery index.
                     num = 0
 
                     For num2 = result.Count - 1 To 0 Step -1
 
-                        If result(num2)(0).Split("-"c)(0) <> input Then
+                        If result(num2)(0).Split("-"c)(0) <> day Then
                             num += 1
-                            input = result(num2)(0).Split("-"c)(0)
+                            day = result(num2)(0).Split("-"c)(0)
                         End If
 
                         ' Cuts at the first row of the (天数+1)th newest day, so 天数 = 2 keeps the
@@ -388,8 +387,8 @@ Partial Public Class LotteryScraper
         Dim endTime As Date = CDate(Format(开奖时间, StringTable.StringPool.Get(9646)) & StringTable.StringPool.Get(14086))
         ' Counts 5-minute slots from the start time on the day of 开奖时间: 12 minutes after it gives
         ' 1 + 2 = 3.
-        Dim num As Integer = CInt(1.0 + Math.Floor((开奖时间 - startTime).TotalMinutes / 5.0))
-        Return Format(开奖时间, StringTable.StringPool.Get(10912) & Format(num, StringTable.StringPool.Get(12998)))
+        Dim slot As Integer = CInt(1.0 + Math.Floor((开奖时间 - startTime).TotalMinutes / 5.0))
+        Return Format(开奖时间, StringTable.StringPool.Get(10912) & Format(slot, StringTable.StringPool.Get(12998)))
     End Function
 
     Public Function 期号转标准(期号样板 As String, 非标准期号 As String) As String
@@ -409,7 +408,7 @@ Partial Public Class LotteryScraper
             Case StringTable.StringPool.Get(6832)
                 Return Now.Year.ToString().Substring(0, 2) & 非标准期号.Insert(6, StringTable.StringPool.Get(5326))
             Case StringTable.StringPool.Get(14206), StringTable.StringPool.Get(14230)
-                Dim parts As [String]() = Split(非标准期号, StringTable.StringPool.Get(2322))
+                Dim parts As String() = Split(非标准期号, StringTable.StringPool.Get(2322))
                 Return parts(0) & StringTable.StringPool.Get(2322) & Format(CInt(parts(1)), StringTable.StringPool.Get(12998))
             Case StringTable.StringPool.Get(14256)
                 ' Prepends the full current year, so an issue read across a year change takes the
@@ -418,7 +417,7 @@ Partial Public Class LotteryScraper
             Case StringTable.StringPool.Get(14276)
                 Return Now.Year.ToString() & 非标准期号.Insert(4, StringTable.StringPool.Get(2322))
             Case StringTable.StringPool.Get(14294)
-                Dim parts2 As [String]() = Split(非标准期号, StringTable.StringPool.Get(2322))
+                Dim parts2 As String() = Split(非标准期号, StringTable.StringPool.Get(2322))
                 Return Now.Year.ToString() & parts2(0) & StringTable.StringPool.Get(2322) & Format(CInt(parts2(1)), StringTable.StringPool.Get(12998))
             Case StringTable.StringPool.Get(14310)
                 Return Format(Now, StringTable.StringPool.Get(14320)) & StringTable.StringPool.Get(2322) & 非标准期号

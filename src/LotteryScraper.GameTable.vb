@@ -604,8 +604,6 @@ Partial Public Class LotteryScraper
             .末开时间 = StringTable.StringPool.GetString(2156)
             .跨天 = False
         End With
-        lotteryList.Add(New caipiao)
-        lotteryList.RemoveAt(lotteryList.Count - 1)
         ' Every array is sized from the same final count, so the nine arrays always have equal
         ' length with indexes from 0 to Count − 1. ReDim without Preserve discards any values left
         ' from an earlier call.
